@@ -45,6 +45,7 @@ namespace VALRETIA.SETool_CamModeler
             CamFileHandler = new CamExportFileHandler( modelConfig, Mesg);
             CamFileHandler.SetPartFile(PartFileName);
             CamFileHandler.CustSuffix = modelConfig.SuffixText;
+            CamFileHandler.FileSuffixOption = modelConfig.SuffixMethod;
             CamFileHandler.SetTargetPath(modelConfig.UserDefinedPath, modelConfig.OutFilePath);
             CamFileHandler.Comment = modelConfig.Comment;
         }

@@ -167,7 +167,7 @@ namespace VALRETIA.SETool_CamModeler
                 // No break here, so if several holes share the name, the last match wins.
                 foreach (Hole hole in model.Holes)
                 {
-                    if (hole.SystemName == action.HoleFeatureName)
+                    if (hole.DisplayName == action.HoleFeatureName)
                     {
                         holeData = hole.HoleData as HoleData;
                     }
@@ -204,9 +204,8 @@ namespace VALRETIA.SETool_CamModeler
                 foreach (UserDefinedPattern udp in model.UserDefinedPatterns)
                 {
 
-                    // Patterns are matched by Name, but simple holes by SystemName, so
-                    // HoleFeatureName must hold the matching kind of name.
-                    if (udp.Name == action.HoleFeatureName)
+                    // HoleFeatureName holds the display name that AddHoleDimensions passed.
+                    if (udp.DisplayName == action.HoleFeatureName)
                     {
                         userPattern = udp;
                         break;

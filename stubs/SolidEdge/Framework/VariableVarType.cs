@@ -1,0 +1,9 @@
+// Stand-in for Solid Edge, not the product itself: it lets the project's code run without the CAD system.
+namespace SolidEdgeFramework_VALRETIA
+{
+    public enum VariableVarType
+    {
+        SeVariableVarTypeDimension = 1,
+        SeVariableVarTypeBoth = 3
+    }
+}

@@ -1,0 +1,8 @@
+// Stand-in for Solid Edge, not the product itself: it lets the project's code run without the CAD system.
+namespace SolidEdgePart_VALRETIA
+{
+    public class HoleData
+    {
+        public double HoleDiameter { get; set; }
+    }
+}
