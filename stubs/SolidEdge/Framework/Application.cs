@@ -1,4 +1,5 @@
 // Stand-in for Solid Edge, not the product itself: it lets the project's code run without the CAD system.
+using System;
 using System.IO;
 using System.Runtime.InteropServices;
 
@@ -46,7 +47,7 @@ namespace SolidEdgeFramework_VALRETIA
         {
             if (parameter == ApplicationGlobalConstants.seApplicationGlobalClassificationFile)
             {
-                value = Path.Combine(Path.GetDirectoryName(typeof(Application).Assembly.Location), "FitClasses.txt");
+                value = Path.Combine(Path.GetDirectoryName(new Uri(typeof(Application).Assembly.CodeBase).LocalPath), "FitClasses.txt");
             }
         }
     }
