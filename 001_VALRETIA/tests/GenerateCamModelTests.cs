@@ -5,10 +5,12 @@ using System.Reflection;
 using SolidEdgeFramework_VALRETIA;
 using SolidEdgeFrameworkSupport_VALRETIA;
 using SolidEdgePart_VALRETIA;
+using VALRETIA.Common;
 using VALRETIA.Framework.Text;
 using VALRETIA.PartExtractor;
 using VALRETIA.SETool_CamModeler;
 using Xunit;
+using Forms = System.Windows.Forms;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
@@ -74,6 +76,8 @@ namespace VALRETIA.Tests
             string output = RunMain("-f", Path.Combine(Samples, "Shaft.par"), "-o", Path.Combine(dir, "ShaftCAM.par"), "-v");
 
             Assert.True(output.Contains("Dimensions with tolerance = 4"), output);
+            Assert.Contains("Changing Dimension        = 4", output);
+            Assert.Equal(0, Environment.ExitCode);
             PartDocument cam = Open(Path.Combine(dir, "ShaftCAM.par"));
             Assert.Equal(0.050025, Dim(cam, "Length").Value, 12);
             Assert.Equal(0.0199895, Dim(cam, "Diameter").Value, 12);
@@ -94,6 +98,52 @@ namespace VALRETIA.Tests
             Assert.Contains("Output directory not found", output);
             Assert.Equal(1, Environment.ExitCode);
             Environment.ExitCode = 0;
+        }
+
+        [Fact]
+        public void Main_ReportsAPartThatCannotBeOpenedAndExitsWithOne()
+        {
+            string dir = NewDirectory();
+            File.WriteAllText(Path.Combine(dir, "Broken.par"), "not a part");
+
+            string output = RunMain("-f", Path.Combine(dir, "Broken.par"), "-o", Path.Combine(dir, "BrokenCAM.par"));
+
+            Assert.Contains("(Error):: Cannot open part file", output);
+            Assert.Equal(1, Environment.ExitCode);
+            Environment.ExitCode = 0;
+        }
+
+        [Fact]
+        public void CreateCAMModel_SwitchesAlertsBackOnWhenAPartActionThrows()
+        {
+            ModelOptions options = Options();
+            options.GenerateMode = CamModelGenerator.EModelGenerateMode.GenerateFromPartCopy;
+            string part = Path.Combine(Samples, "Shaft.par");
+            CamModelGenerator generator = new CamModelGenerator(options, part, null);
+            generator.CamFileHandler.SetTargetPath(true, NewDirectory());
+            SolidEdgeFramework_VALRETIA.Application app = new SolidEdgeFramework_VALRETIA.Application();
+            app.Documents.Open(part);
+
+            Assert.Throws<InvalidCastException>(() => generator.CreateCAMModel(app));
+            Assert.True(app.DisplayAlerts);
+        }
+
+        [Fact]
+        public void GetAnswer_KeepsTheButtonTheUserClickedWhenTheConsoleAlsoPrints()
+        {
+            Messages messages = new Messages { DoMessageForm = true, DoMessageConsole = true };
+            Forms.Timer user = new Forms.Timer { Interval = 100 };
+            user.Tick += (sender, e) =>
+            {
+                foreach (Forms.Form box in Forms.Application.OpenForms.Cast<Forms.Form>().ToList())
+                {
+                    user.Stop();
+                    box.Controls.OfType<Forms.Button>().Single(button => button.Text == "No").PerformClick();
+                }
+            };
+            user.Start();
+
+            Assert.Equal(Forms.DialogResult.No, messages.GetAnswer("Overwrite?", Forms.MessageBoxButtons.YesNo));
         }
 
         [Fact]

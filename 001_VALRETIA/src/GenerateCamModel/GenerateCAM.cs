@@ -43,7 +43,7 @@ namespace GenerateCamModel
             msg.VerboseMode = args.Verbose;
             SEApp = seApplication;
             // With no application or an unopenable part, CamModelGen stays null and
-            // GenerateCamFile then does nothing.
+            // GenerateCamFile then returns false.
             if (SEApp != null)
             {
                 GOpts = new ToolGlobalOptions1();
@@ -66,6 +66,10 @@ namespace GenerateCamModel
                     CamModelGen = SetupModelGenerator(progPath, args.PartFile,  args.Verbose);
                     CamModelGen.CamFileHandler.TargetFileName = args.TargetFileName;
                 }
+                else
+                {
+                    msg.Show(string.Format("Cannot open part file: {0}", args.PartFile), Messages.ESeverty.Error);
+                }
             }
         }
 
@@ -75,7 +79,7 @@ namespace GenerateCamModel
         /// </summary>
         public bool GenerateCamFile(string camFile, string outFileType)
         {
-            // Never set to true, so callers always receive false whatever the outcome.
+            // True only when the CAM model was created and saved.
             bool allOK = false;
 
             if (CamModelGen != null)
@@ -105,22 +109,20 @@ namespace GenerateCamModel
                 }
                 else
                 {
-                    // DimActions is printed before FillActions runs, so this count reflects the
-                    // state before the filter is applied.
+                    // The filter must be set before FillActions, which builds the action list from
+                    // the filtered dimensions.
+                    Dimensions.SetFilter(MOpts.DimensionSelectOption);
+                    CamModelGen.FillActions(Dimensions);
                     msg.Show("Total dimensions          = " + Dimensions.Count.ToString());
                     msg.Show("Changing Dimension        = " + CamModelGen.DimActions.Count.ToString());
                     msg.Show("Dimensions with tolerance = " + Dimensions.DimsWithToleranceCount.ToString());
                     msg.Show("Dimensions with class     = " + Dimensions.DimsWithClassCount.ToString());
                     msg.Show("Dimensions with formula   = " + Dimensions.DimsDrivingWithFormulaCount.ToString());
 
-                    // The filter must be set before FillActions, which builds the action list from
-                    // the filtered dimensions.
-                    Dimensions.SetFilter(MOpts.DimensionSelectOption);
-                    CamModelGen.FillActions(Dimensions);
                     if (CamModelGen.DimActions.Count > 0)
                     {
                         msg.Show("process");
-                        CamModelGen.CreateCAMModel(SEApp);
+                        allOK = CamModelGen.CreateCAMModel(SEApp);
                     }
                     else
                     {

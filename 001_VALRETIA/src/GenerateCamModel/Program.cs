@@ -43,7 +43,10 @@ namespace GenerateCamModel
                     if (Check(SEapp))
                     {
                         GenerateCAM cam = new GenerateCAM(SEapp, progPath, AssemblyTitle(),CliArguments);
-                        cam.GenerateCamFile(CliArguments.TargetPath, CliArguments.OutputFileTyle);
+                        if (!cam.GenerateCamFile(CliArguments.TargetPath, CliArguments.OutputFileTyle))
+                        {
+                            Environment.ExitCode = 1;
+                        }
                         // CloseSE sets SEapp to null only when it actually quits, so a non-null
                         // value here means Solid Edge stayed open.
                         CloseSE(ref SEapp);
@@ -55,15 +58,20 @@ namespace GenerateCamModel
                     else
                     {
                         Console.WriteLine("This Version of Solid Edge is not supported!");
+                        CloseSE(ref SEapp);
+                        Environment.ExitCode = 1;
                     }
+                }
+                else
+                {
+                    Environment.ExitCode = 1;
                 }
             }
             else
             {
                 Console.WriteLine(@"Arguments not validated:");
                 Console.WriteLine(OptionError);
-                // Exit code 1 is set only for invalid arguments; failures inside Solid Edge leave
-                // it unchanged.
+                // Exit code 1 is set for invalid arguments and whenever no CAM model was created.
                 Environment.ExitCode = 1;
             }
         }

@@ -164,15 +164,13 @@ namespace VALRETIA.Common
         }
 
         /// <summary>
-        /// On the console no user input is read: the answer is the default button of the chosen
-        /// button set.
+        /// On the console no user input is read: without the message box, the answer is the
+        /// default button of the chosen button set.
         /// </summary>
         private DialogResult ShowQuestion(string message, ESeverty severity, MessageBoxButtons btn,
            MessageBoxDefaultButton def)
         {
             DialogResult returnValue = DialogResult.None;
-            // When both outputs are on, the console default below overwrites the answer the user
-            // picked in the box.
             if (DoMessageForm)
             {
                 MessageBoxIcon mbIcon = MessageBoxIcon.Question;
@@ -192,83 +190,86 @@ namespace VALRETIA.Common
             }
             if (DoMessageConsole)
             {
-                switch (btn)
+                if (!DoMessageForm)
                 {
-                    case MessageBoxButtons.AbortRetryIgnore:
-                        if (def == MessageBoxDefaultButton.Button1)
-                        {
-                            returnValue = DialogResult.Abort;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button2)
-                        {
-                            returnValue = DialogResult.Retry;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button3)
-                        {
-                            returnValue = DialogResult.Ignore;
-                        }
-                        break;
-                    case MessageBoxButtons.OKCancel:
-                        if (def == MessageBoxDefaultButton.Button1)
-                        {
+                    switch (btn)
+                    {
+                        case MessageBoxButtons.AbortRetryIgnore:
+                            if (def == MessageBoxDefaultButton.Button1)
+                            {
+                                returnValue = DialogResult.Abort;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button2)
+                            {
+                                returnValue = DialogResult.Retry;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button3)
+                            {
+                                returnValue = DialogResult.Ignore;
+                            }
+                            break;
+                        case MessageBoxButtons.OKCancel:
+                            if (def == MessageBoxDefaultButton.Button1)
+                            {
+                                returnValue = DialogResult.OK;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button2)
+                            {
+                                returnValue = DialogResult.Cancel;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button3)
+                            {
+                                // OKCancel has no third button, so Button3 gives None.
+                                returnValue = DialogResult.None;
+                            }
+                            break;
+                        case MessageBoxButtons.RetryCancel:
+                            if (def == MessageBoxDefaultButton.Button1)
+                            {
+                                returnValue = DialogResult.Retry;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button2)
+                            {
+                                returnValue = DialogResult.Cancel;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button3)
+                            {
+                                returnValue = DialogResult.None;
+                            }
+                            break;
+                        case MessageBoxButtons.YesNo:
+                            if (def == MessageBoxDefaultButton.Button1)
+                            {
+                                returnValue = DialogResult.Yes;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button2)
+                            {
+                                returnValue = DialogResult.No;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button3)
+                            {
+                                returnValue = DialogResult.None;
+                            }
+                            break;
+                        case MessageBoxButtons.YesNoCancel:
+                            if (def == MessageBoxDefaultButton.Button1)
+                            {
+                                returnValue = DialogResult.Yes;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button2)
+                            {
+                                returnValue = DialogResult.No;
+                            }
+                            else if (def == MessageBoxDefaultButton.Button3)
+                            {
+                                returnValue = DialogResult.Cancel;
+                            }
+                            break;
+                        default:
+                            // Covers OK alone and any other button set not listed, answering OK.
                             returnValue = DialogResult.OK;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button2)
-                        {
-                            returnValue = DialogResult.Cancel;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button3)
-                        {
-                            // OKCancel has no third button, so Button3 gives None.
-                            returnValue = DialogResult.None;
-                        }
-                        break;
-                    case MessageBoxButtons.RetryCancel:
-                        if (def == MessageBoxDefaultButton.Button1)
-                        {
-                            returnValue = DialogResult.Retry;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button2)
-                        {
-                            returnValue = DialogResult.Cancel;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button3)
-                        {
-                            returnValue = DialogResult.None;
-                        }
-                        break;
-                    case MessageBoxButtons.YesNo:
-                        if (def == MessageBoxDefaultButton.Button1)
-                        {
-                            returnValue = DialogResult.Yes;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button2)
-                        {
-                            returnValue = DialogResult.No;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button3)
-                        {
-                            returnValue = DialogResult.None;
-                        }
-                        break;
-                    case MessageBoxButtons.YesNoCancel:
-                        if (def == MessageBoxDefaultButton.Button1)
-                        {
-                            returnValue = DialogResult.Yes;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button2)
-                        {
-                            returnValue = DialogResult.No;
-                        }
-                        else if (def == MessageBoxDefaultButton.Button3)
-                        {
-                            returnValue = DialogResult.Cancel;
-                        }
-                        break;
-                    default:
-                        // Covers OK alone and any other button set not listed, answering OK.
-                        returnValue = DialogResult.OK;
-                        break;
+                            break;
+                    }
                 }
                 string sev = "";
                 if (severity != ESeverty.Normal)

@@ -148,46 +148,54 @@ namespace VALRETIA.SETool_CamModeler
                         return false;
                     }
                     // Alerts are switched off only while the copy is saved, edited and re-saved;
-                    // every return path below switches them back on before leaving.
+                    // the finally below switches them back on, also when an action throws.
                     SEAppl.DisplayAlerts = false;
                     // All changes are made in a reopened copy, so the user's active document is
                     // never modified; it is reactivated only after the copy has been saved and
                     // closed.
-                    oRefDoc = SaveActiveDocumentAsTempFile(SEAppl, oDoc, TempFile);
-                    if (oRefDoc != null)
+                    try
                     {
-                        if (this.DoActionsInPart(oRefDoc))
+                        oRefDoc = SaveActiveDocumentAsTempFile(SEAppl, oDoc, TempFile);
+                        if (oRefDoc != null)
                         {
-                            if (CamFileHandler.SaveCAMPartAndDeleteTmpFile(oRefDoc, TempFile))
+                            if (this.DoActionsInPart(oRefDoc))
                             {
-                                // Lets the application finish pending work from the save and close
-                                // before the original document is activated again.
-                                SEAppl.DoIdle();
-                                oRefDoc = null;
-                                oDoc.Activate();
-                                oDoc = null;
-                                SEAppl.DisplayAlerts = true;
+                                if (CamFileHandler.SaveCAMPartAndDeleteTmpFile(oRefDoc, TempFile))
+                                {
+                                    // Lets the application finish pending work from the save and close
+                                    // before the original document is activated again.
+                                    SEAppl.DoIdle();
+                                    oRefDoc = null;
+                                    oDoc.Activate();
+                                    oDoc = null;
+                                    SEAppl.DisplayAlerts = true;
+                                }
+                                else
+                                {
+                                    SEAppl.DoIdle();
+                                    SEAppl.DisplayAlerts = true;
+                                    return false; // save failed
+                                }
                             }
                             else
                             {
-                                SEAppl.DoIdle();
+                                oRefDoc.Close(false);
                                 SEAppl.DisplayAlerts = true;
-                                return false; // save failed
+                                return false;  // Error (canceled by user)
                             }
                         }
                         else
                         {
                             SEAppl.DisplayAlerts = true;
-                            return false;  // Error (canceled by user)
+                            return false; // no active document
                         }
+                        SEAppl.DisplayAlerts = true;
+                        return true; // save ok
                     }
-                    else
+                    finally
                     {
                         SEAppl.DisplayAlerts = true;
-                        return false; // no active document
                     }
-                    SEAppl.DisplayAlerts = true;
-                    return true; // save ok
                 }
                 else
                 {
@@ -953,6 +961,7 @@ namespace VALRETIA.SETool_CamModeler
                 }
                 catch (Exception e)
                 {
+                    oNewDoc.Close(false);
                     Mesg.Show("ErrorFileDelete", Common.Messages.ESeverty.Error, "Messages", TempFilename, e.Message);
                     return false;
                 }

@@ -209,13 +209,17 @@ namespace VALRETIA.SETool_CamModeler
 
                             if (dim != null)
                             {
-                                computedDim = new SEComputedDimTolInfo(dim, ModelOptions);
-                                logger.DebugFormat("Dim {0}, Error={1}, CAM Selected={2}", computedDim.DimInfo, computedDim.DimInfo.TolErrorMessage, computedDim.GetUsableForCAM(ModelOptions.DimensionSelectOption));
-                                Add(computedDim.DimInfo.SystemName, computedDim);
-
-                                // free com object
-                                ToolBaseFunctions.ReleaseCOM(dim);
-
+                                try
+                                {
+                                    computedDim = new SEComputedDimTolInfo(dim, ModelOptions);
+                                    logger.DebugFormat("Dim {0}, Error={1}, CAM Selected={2}", computedDim.DimInfo, computedDim.DimInfo.TolErrorMessage, computedDim.GetUsableForCAM(ModelOptions.DimensionSelectOption));
+                                    Add(computedDim.DimInfo.SystemName, computedDim);
+                                }
+                                finally
+                                {
+                                    // free com object
+                                    ToolBaseFunctions.ReleaseCOM(dim);
+                                }
                             }
                         }
                         catch
