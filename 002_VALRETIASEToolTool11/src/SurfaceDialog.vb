@@ -32,7 +32,8 @@ Friend Class SurfaceDialog
         If status > 0 Then Me.Text = "Surface Texture Summary"
 
         'You can also expose each control caption so a user can "localize" them by editing an xml file.
-        Me.Text = VALRETIATool.ToolNls.GetNLString("SurfaceDialog.DlgHeader", status)
+        Dim header As String = VALRETIATool.ToolNls.GetNLString("SurfaceDialog.DlgHeader", status)
+        If status = 0 Then Me.Text = header
         Me.BtnOK.Text = VALRETIATool.ToolNls.GetNLString("SurfaceDialog.BtnOK", status)
         Me.BtnCancel.Text = VALRETIATool.ToolNls.GetNLString("SurfaceDialog.BtnCancel", status)
 
@@ -71,10 +72,10 @@ Friend Class SurfaceDialog
         Try
             myDraftSheet = (CType(VALRETIATool.SEApplication.ActiveDocument, SolidEdgeDraft_VALRETIA.DraftDocument)).ActiveSheet
             localOptions.SaveDataToSheet(myDraftSheet)
-
-            ToolBase.ReleaseCOM(myDraftSheet)
         Catch ex As Exception
 
+        Finally
+            ToolBase.ReleaseCOM(myDraftSheet)
         End Try
 
         ' Hidden rather than closed; OK and Cancel both advance the command, and the caller tells
