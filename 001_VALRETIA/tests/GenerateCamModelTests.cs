@@ -89,24 +89,19 @@ namespace VALRETIA.Tests
         }
 
         [Fact]
-        public void Main_RefusesAMissingPartAndAMissingOutputDirectory()
+        public void Main_RefusesMissingFilesAndAPartThatCannotBeOpenedWithExitCodeOne()
         {
-            string output = RunMain("-f", "missing.par", "-o", Path.Combine(NewDirectory(), "none", "out.par"));
+            string dir = NewDirectory();
+            string output = RunMain("-f", "missing.par", "-o", Path.Combine(dir, "none", "out.par"));
 
             Assert.Contains("Arguments not validated", output);
             Assert.Contains("Input PAR file not found", output);
             Assert.Contains("Output directory not found", output);
             Assert.Equal(1, Environment.ExitCode);
             Environment.ExitCode = 0;
-        }
 
-        [Fact]
-        public void Main_ReportsAPartThatCannotBeOpenedAndExitsWithOne()
-        {
-            string dir = NewDirectory();
             File.WriteAllText(Path.Combine(dir, "Broken.par"), "not a part");
-
-            string output = RunMain("-f", Path.Combine(dir, "Broken.par"), "-o", Path.Combine(dir, "BrokenCAM.par"));
+            output = RunMain("-f", Path.Combine(dir, "Broken.par"), "-o", Path.Combine(dir, "BrokenCAM.par"));
 
             Assert.Contains("(Error):: Cannot open part file", output);
             Assert.Equal(1, Environment.ExitCode);
