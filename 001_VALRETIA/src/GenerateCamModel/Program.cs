@@ -153,7 +153,7 @@ namespace GenerateCamModel
         {
             // Accepts major versions up to 220 inclusive; a null application counts as
             // unsupported.
-            return (seApp != null ? !(Version.Parse(seApp.Version).Major > 220) : false);
+            return seApp != null && Version.Parse(seApp.Version).Major <= 220;
         }
 
         public static string AssemblyTitle()

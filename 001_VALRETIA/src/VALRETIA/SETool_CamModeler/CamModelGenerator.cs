@@ -69,10 +69,10 @@ namespace VALRETIA.SETool_CamModeler
             bool result = false;
             try
             {
-                PartDocument e = doc as PartDocument;
-                if (e.ModelingMode == ModelingModeConstants.seModelingModeOrdered && 
-                    e.DesignEdgebarFeatures.Count == 4 &&
-                    e.DesignEdgebarFeatures.Item(4) is CopiedPart)
+                PartDocument partDoc = doc as PartDocument;
+                if (partDoc.ModelingMode == ModelingModeConstants.seModelingModeOrdered && 
+                    partDoc.DesignEdgebarFeatures.Count == 4 &&
+                    partDoc.DesignEdgebarFeatures.Item(4) is CopiedPart)
                 {
                     result = true;
                 }
@@ -327,9 +327,8 @@ namespace VALRETIA.SETool_CamModeler
                         ModelConfig.ProcessSynchDimensions = attValueBool;
                     }
 
-                    System.Globalization.CultureInfo Info = System.Globalization.CultureInfo.InvariantCulture;
-                    // Parsed with the current culture, unlike the invariant format used when
-                    // writing; the culture object above is not passed in.
+                    // Parsed with the current culture; the invariant sortable form written by
+                    // SetCAMModelAttributes reads the same in any culture.
                     if (DateTime.TryParse(_GenerateInfo.GetAttributeByName( oMod, ATTR_DATE_CAM_MODEL), out attDateValue))
                     {
                         CamModelGenerateUTCDate = attDateValue;
@@ -411,12 +410,10 @@ namespace VALRETIA.SETool_CamModeler
                     double cancelValue = 0;
                     bool checkProfCoplanar = true;
                     bool checkLastDimensionRule = true;
-                    System.Array movedDependents = null;
-                    System.Array missDependents = null;
                     // MoveToSynchronous takes these arrays by reference, so they are created empty
                     // instead of being passed as null.
-                    movedDependents = System.Array.CreateInstance(typeof(string), 0);
-                    missDependents = System.Array.CreateInstance(typeof(string), 0);
+                    System.Array movedDependents = System.Array.CreateInstance(typeof(string), 0);
+                    System.Array missDependents = System.Array.CreateInstance(typeof(string), 0);
                     int numMovedDependents = 0;
                     int numProcessedDependents = 0;
                     CamDoc.MoveToSynchronous(moveToPart, checkProfCoplanar, checkLastDimensionRule, ref numMovedDependents, ref movedDependents, ref numProcessedDependents, ref missDependents, ref cancelValue);
@@ -442,8 +439,7 @@ namespace VALRETIA.SETool_CamModeler
         {
             bool Err = false;
             VariableList ls = null;
-            Variables vars = null;
-            vars = PartDoc.Variables as Variables;
+            Variables vars = PartDoc.Variables as Variables;
 
             if (RemoveTolerances | RemoveFormulas)
             {
@@ -578,9 +574,7 @@ namespace VALRETIA.SETool_CamModeler
             bool Err = false;
             Dim dim;
             VariableList ls = null;
-            Variables vars = null;
-            vars = PartDoc.Variables as Variables;
-            string acc;
+            Variables vars = PartDoc.Variables as Variables;
             foreach (SEComputedDimTolInfo seComp in Dims.Values)
             {
                 if (seComp.HasCamAttribute)
@@ -615,10 +609,9 @@ namespace VALRETIA.SETool_CamModeler
                     }
                     else
                     {
-                        acc = seComp.DimInfo.SystemName;
                         // Looks the dimension up by its system name, whereas the other methods use
                         // DimName.
-                        ls = vars.Query(acc) as VariableList;
+                        ls = vars.Query(seComp.DimInfo.SystemName) as VariableList;
                         if (ls.Count > 0)
                         {
                             dim = (Dim)ls.Item(1);
@@ -654,8 +647,7 @@ namespace VALRETIA.SETool_CamModeler
         {
             bool Err = false;
             SolidEdgeFrameworkSupport_VALRETIA.Dimension dim;
-            SolidEdgeFramework_VALRETIA.Variables vars = null;
-            vars = PartDoc.Variables as Variables;
+            SolidEdgeFramework_VALRETIA.Variables vars = PartDoc.Variables as Variables;
 
             foreach (SEComputedDimTolInfo seComp in Dims.Values)
             {
@@ -709,8 +701,7 @@ namespace VALRETIA.SETool_CamModeler
         {
             bool Err = false;
             SolidEdgeFrameworkSupport_VALRETIA.Dimension dim;
-            SolidEdgeFramework_VALRETIA.Variables vars = null;
-            vars = PartDoc.Variables as Variables;
+            SolidEdgeFramework_VALRETIA.Variables vars = PartDoc.Variables as Variables;
             foreach (SEComputedDimTolInfo seComp in Dims.Values)
             {
                 if (seComp.HasCamAttribute)
@@ -934,8 +925,7 @@ namespace VALRETIA.SETool_CamModeler
                 }
                 // The path is joined by string concatenation, so OutputFilePath must not end with
                 // a backslash.
-                string result = tmpPath + @"\CAM_Temp.par";
-                return result;
+                return tmpPath + @"\CAM_Temp.par";
             }
 
             internal bool SaveCAMPartAndDeleteTmpFile(SolidEdgePart_VALRETIA.PartDocument oNewDoc, string TempFilename)
@@ -974,7 +964,7 @@ namespace VALRETIA.SETool_CamModeler
                     // hide ref planes
                     for (int i = 1; i <= oNewDoc.RefPlanes.Count; i++)
                     {
-                        SolidEdgePart_VALRETIA.RefPlane RefPlane = oNewDoc.RefPlanes.Item(i) as SolidEdgePart_VALRETIA.RefPlane;
+                        SolidEdgePart_VALRETIA.RefPlane RefPlane = oNewDoc.RefPlanes.Item(i);
                         RefPlane.Visible = false;
                     }
 
@@ -1032,15 +1022,15 @@ namespace VALRETIA.SETool_CamModeler
                         {
                             // Every summary method indexes AutoFileSuffixTexts by its own enum
                             // value, so that array needs one entry for each of the four values.
-                            switch ((int)CalculateSummaryMethod)
+                            switch (CalculateSummaryMethod)
                             {
-                                case (int)ECalcSummaryMethod.maximum:
+                                case ECalcSummaryMethod.maximum:
                                     return "_" + _ModelConfig.AutoFileSuffixTexts[(int)CalculateSummaryMethod];
-                                case (int)ECalcSummaryMethod.mean:
+                                case ECalcSummaryMethod.mean:
                                     return "_" + _ModelConfig.AutoFileSuffixTexts[(int)CalculateSummaryMethod];
-                                case (int)ECalcSummaryMethod.minimum:
+                                case ECalcSummaryMethod.minimum:
                                     return "_" + _ModelConfig.AutoFileSuffixTexts[(int)CalculateSummaryMethod];
-                                case (int)ECalcSummaryMethod.mixed:
+                                case ECalcSummaryMethod.mixed:
                                     return "_" + _ModelConfig.AutoFileSuffixTexts[(int)CalculateSummaryMethod];
                                 default:
                                     return "";
@@ -1049,8 +1039,7 @@ namespace VALRETIA.SETool_CamModeler
                     case ToolOptionValues.EFileSuffix.UserDefined:
                         {
                             // An empty custom text still leaves a trailing underscore.
-                            string custSuf = "_" + customText;
-                            return custSuf;
+                            return "_" + customText;
                         }
                     case ToolOptionValues.EFileSuffix.NoSuffix:
                     {

@@ -162,10 +162,10 @@ namespace VALRETIA.SETool_CamModeler
                 try
                 {
                     object classFile = null;
-                    PartDoc.Application.GetGlobalParameter((ApplicationGlobalConstants)ApplicationGlobalConstants.seApplicationGlobalClassificationFile, ref classFile);
+                    PartDoc.Application.GetGlobalParameter(ApplicationGlobalConstants.seApplicationGlobalClassificationFile, ref classFile);
                     tolFileString = classFile.ToString();
                 }
-                catch { };
+                catch { }
 
                 vars = (SolidEdgeFramework_VALRETIA.Variables)PartDoc.Variables;
 
@@ -433,7 +433,7 @@ namespace VALRETIA.SETool_CamModeler
 
             // A CAM model or existing CAM data makes the filter user-defined, so the stored
             // selection is kept.
-            if ((IsCAMModel || CamDimensionsFound || CamSavedDimensionsFound))
+            if (IsCAMModel || CamDimensionsFound || CamSavedDimensionsFound)
             {
                 // don't use finish mill in filter for process modes
                 this.ModelOptions.DimensionSelectOption = ToolOptionValues.EDimSelectOption.UserDefined;

@@ -469,7 +469,7 @@ namespace VALRETIA.SETool_CamModeler
             int dimCount = 0;
            
                        
-            SEComputedDimTolInfo computedDim = new SEComputedDimTolInfo((SolidEdgeFrameworkSupport_VALRETIA.Dimension)null, modelOptions);
+            SEComputedDimTolInfo computedDim = new SEComputedDimTolInfo(null, modelOptions);
             computedDim.Name = holeName;
             computedDim.SystemName = holeSystemName;
 
