@@ -18,7 +18,7 @@ Public Class LocalWPFOptions
         SurfaceRoughnessItems = globalConfig.SurfaceRoughnessValues
 
         Dim atts As New SEAttributes With {.AttributeListName = SheetAttributeSet}
-        If atts.get_AttributesCount(sheet) > 0 Then
+        If atts.GetAttributesCount(sheet) > 0 Then
             SymbolIndex = CInt(atts.GetAttributeByName(sheet, "SymbolIndex"))
             ProductionMethod = atts.GetAttributeByName(sheet, "ProductionMethod")
             SurfaceRoughness = atts.GetAttributeByName(sheet, "SurfaceRoughness")

@@ -26,7 +26,7 @@ namespace VALRETIA.SETool_CamModeler
             DimNominalValue = dim.Value;
             DimensionHasNominalValue = true;
             SEAttributes atts = DimAttributes();
-            HasCamAttribute = atts.get_AttributesCount(dim) > 0;
+            HasCamAttribute = atts.GetAttributesCount(dim) > 0;
             int calc;
             if (int.TryParse(atts.GetAttributeByName(dim, ATTR_CALCULATION), out calc)
                 && Enum.IsDefined(typeof(ToolOptionValues.ETypeOfCalculation), calc))

@@ -277,7 +277,7 @@ namespace VALRETIA.SETool_CamModeler
             VALRETIA.SolidEdge.Model.SEAttributes _GenerateInfo = new VALRETIA.SolidEdge.Model.SEAttributes();
             _GenerateInfo.AttributeListName = "PBUCAMAction";
             SolidEdgePart_VALRETIA.Model oMod = ParDoc.Models.Item(1);
-            if (_GenerateInfo.get_AttributesCount( oMod ) > 0)
+            if (_GenerateInfo.GetAttributesCount( oMod ) > 0)
             {
                 bool isCAM;
                 Boolean.TryParse(_GenerateInfo.GetAttributeByName( oMod, ATTR_IS_CAM_MODEL), out isCAM);

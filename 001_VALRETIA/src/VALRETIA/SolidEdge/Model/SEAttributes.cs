@@ -11,7 +11,7 @@ namespace VALRETIA.SolidEdge.Model
     {
         public string AttributeListName { get; set; }
 
-        public int get_AttributesCount(object seObject)
+        public int GetAttributesCount(object seObject)
         {
             dynamic set = FindSet(seObject, AttributeListName);
             return set == null ? 0 : (int)set.Count;
