@@ -115,7 +115,6 @@ Friend Class SurfaceDialog
     End Sub
 
     Private Function GetStartSymbol() As Object
-        Dim localOptions As LocalWPFOptions = DirectCast(Me.UcSurface1.DataContext, LocalWPFOptions)
         ' A fresh symbol keeps values from an earlier confirmation from carrying over.
         _symbol = New SurfFinishSymb()
 
@@ -154,21 +153,18 @@ Friend Class SurfaceDialog
                 Else
                     _symbol.SurfaceFinishSymbol = SolidEdgeConstants_VALRETIA.DimSurfTextureSymTypeConstants.igDimSurfTextureSymBasicNoMaterialRemoval
                 End If
-                Exit Select
             Case 1
                 If hasTextExpression Then
                     _symbol.SurfaceFinishSymbol = SolidEdgeConstants_VALRETIA.DimSurfTextureSymTypeConstants.igDimSurfTextureSymBasicExpandedMaterialRemoval
                 Else
                     _symbol.SurfaceFinishSymbol = SolidEdgeConstants_VALRETIA.DimSurfTextureSymTypeConstants.igDimSurfTextureSymBasicMaterialRemoval
                 End If
-                Exit Select
             Case 2
                 If hasTextExpression Then
                     _symbol.SurfaceFinishSymbol = SolidEdgeConstants_VALRETIA.DimSurfTextureSymTypeConstants.igDimSurfTextureSymBasicExpandedMaterialRemovalOptional
                 Else
                     _symbol.SurfaceFinishSymbol = SolidEdgeConstants_VALRETIA.DimSurfTextureSymTypeConstants.igDimSurfTextureSymBasicMaterialRemovalOptional
                 End If
-                Exit Select
             ' With nothing selected (-1), the new symbol's default type is kept.
             Case Else
                 'Do nothing
