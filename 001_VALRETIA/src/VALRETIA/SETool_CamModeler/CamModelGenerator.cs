@@ -168,28 +168,23 @@ namespace VALRETIA.SETool_CamModeler
                                     oRefDoc = null;
                                     oDoc.Activate();
                                     oDoc = null;
-                                    SEAppl.DisplayAlerts = true;
                                 }
                                 else
                                 {
                                     SEAppl.DoIdle();
-                                    SEAppl.DisplayAlerts = true;
                                     return false; // save failed
                                 }
                             }
                             else
                             {
                                 oRefDoc.Close(false);
-                                SEAppl.DisplayAlerts = true;
                                 return false;  // Error (canceled by user)
                             }
                         }
                         else
                         {
-                            SEAppl.DisplayAlerts = true;
                             return false; // no active document
                         }
-                        SEAppl.DisplayAlerts = true;
                         return true; // save ok
                     }
                     finally
